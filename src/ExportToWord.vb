@@ -42,10 +42,10 @@ Public Class ExportToWord
     Private _ExportFormat As constExportFormat = constExportFormat.Word
 
     ''' <summary>
-    ''' Created together with this object; it is quit and disposed at the end of
+    ''' Created when DipendentiTesserinoRun starts; it is quit and disposed at the end of
     ''' DipendentiTesserinoRun, on both the success path and the error path.
     ''' </summary>
-    Private ReadOnly objWord As New NetOffice.WordApi.Application
+    Private objWord As NetOffice.WordApi.Application
 #End Region
 
 #Region " Property "
@@ -69,11 +69,13 @@ Public Class ExportToWord
         Dim doc As Document
         Dim objNewDoc As Document
         Dim RowDip As CommonObj.DipendenteClass
+        Dim NomiFile As New List(Of String)
 
         ' Raised before the template is opened and uses the raw ID count, so employees skipped
         ' later are still counted.
         RaiseEvent IniziaElaborazione(IDDipendenti.Count)
 
+        objWord = New NetOffice.WordApi.Application
         Try
             With objWord
                 ' The template is opened once and kept open as the copy source for every employee;
@@ -222,14 +224,21 @@ Public Class ExportToWord
                         Dim NomeFile As String
                         ' "Mario Rossi" becomes "mario rossi.doc" if GetValidName leaves it
                         ' unchanged. A 45-character name is cut to 40 characters before ".doc" is
-                        ' added, so two names that share their first 40 characters map to the same
-                        ' path.
+                        ' added. A name already saved in this run gets " (2)", " (3)" and so on
+                        ' before ".doc", so a namesake does not overwrite an earlier badge.
                         NomeFile = FunzioniFiles.File.GetValidName(RowDip.NomeCompleto.ToLower)
                         If NomeFile.Length > 40 Then
                             NomeFile = NomeFile.Substring(0, 40) & ".doc"
                         Else
                             NomeFile &= ".doc"
                         End If
+                        Dim NomeBase As String = NomeFile
+                        Dim Progressivo As Integer = 1
+                        Do While NomiFile.Contains(NomeFile)
+                            Progressivo += 1
+                            NomeFile = NomeBase.Insert(NomeBase.Length - 4, " (" & Progressivo & ")")
+                        Loop
+                        NomiFile.Add(NomeFile)
                         ' The document is saved here, so the Close that follows with do-not-save
                         ' only releases it.
                         Call doc.SaveAs(SavingPath & NomeFile)
@@ -248,7 +257,7 @@ Public Class ExportToWord
                 Call objWord.Dispose()
             End With
         Catch ex As Exception
-            Call objWord.Quit()
+            Call objWord.Quit(WdSaveOption.wdDoNotSaveChanges)
             Call objWord.Dispose()
 
             ' Shows the full exception text. The run stops at the failing employee, and documents

@@ -10,15 +10,15 @@ Public Class ExportDataTests
 
     ''' <summary>
     ''' The example's badge export: one filled document for each employee with a positive Codice, none
-    ''' for Codice 0 (ID 3) or an ID that the data file lacks (99).
+    ''' for Codice 0 (ID 3) or an ID that the data file lacks (99); a namesake (ID 4) gets a name of its own.
     ''' </summary>
     <Fact>
     Public Sub DipendentiTesserino_SavesOneFilledDocumentPerEmployee()
-        Using Finestra = Program.CreaExportData({Cartella, "1", "2", "3", "99"})
+        Using Finestra = Program.CreaExportData({Cartella, "1", "2", "3", "99", "4"})
             Finestra.ShowDialog()
         End Using
 
-        Assert.Equal({"anna maria giulia bianchi ferretti della.doc", "mario rossi.doc"}, Directory.GetFiles(Cartella).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        Assert.Equal({"anna maria giulia bianchi ferretti della.doc", "mario rossi (2).doc", "mario rossi.doc"}, Directory.GetFiles(Cartella).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
 
         Using Documento = WordprocessingDocument.Open(Path.Combine(Cartella, "mario rossi.doc"), False)
             Dim Corpo = Documento.MainDocumentPart.Document.Body
@@ -33,6 +33,10 @@ Public Class ExportDataTests
             Using Flusso = Immagine.GetStream()
                 Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "mario.rossi.png")).Length, Flusso.Length)
             End Using
+        End Using
+
+        Using Documento = WordprocessingDocument.Open(Path.Combine(Cartella, "mario rossi (2).doc"), False)
+            Assert.Contains("Matricola M0104", Documento.MainDocumentPart.Document.Body.InnerText)
         End Using
 
         Using Documento = WordprocessingDocument.Open(Path.Combine(Cartella, "anna maria giulia bianchi ferretti della.doc"), False)

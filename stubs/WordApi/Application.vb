@@ -24,7 +24,7 @@ Public Class Application
     End Sub
 
     ''' <summary>Closes every open document without saving it.</summary>
-    Public Sub Quit()
+    Public Sub Quit(Optional ByVal SaveChanges As Enums.WdSaveOption = Enums.WdSaveOption.wdDoNotSaveChanges)
         For Each Aperto In Documents.Aperti.ToList
             Aperto.Close()
         Next
