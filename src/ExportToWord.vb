@@ -143,7 +143,7 @@ Public Class ExportToWord
 
                         ' Repositions the selection between the body pass and the shape pass, and
                         ' again before saving.
-                        Call .Selection.GoTo(1, 3, 0)
+                        Call .Selection.GoTo(WdGoToItem.wdGoToPage, WdGoToDirection.wdGoToPrevious, 0)
 
                         If .ActiveDocument.Shapes.Count > 0 Then
 
@@ -219,7 +219,7 @@ Public Class ExportToWord
 
                         End If
 
-                        Call .Selection.GoTo(1, 3, 0)
+                        Call .Selection.GoTo(WdGoToItem.wdGoToPage, WdGoToDirection.wdGoToPrevious, 0)
 
                         Dim NomeFile As String
                         ' "Mario Rossi" becomes "mario rossi.doc" if GetValidName leaves it

@@ -17,4 +17,12 @@ Namespace Enums
         wdReplaceAll = 2
     End Enum
 
+    Public Enum WdGoToItem
+        wdGoToPage = 1
+    End Enum
+
+    Public Enum WdGoToDirection
+        wdGoToPrevious = 3
+    End Enum
+
 End Namespace
