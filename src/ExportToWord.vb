@@ -201,8 +201,7 @@ Public Class ExportToWord
                                 ' selected and replaced by the photo. If the photo file does not
                                 ' load as an image, the bookmark text is cleared instead.
                                 If .Selection.Bookmarks.Count > 0 AndAlso .Selection.Bookmarks.Exists("Tes_Foto") Then
-                                    Dim BookmarkFoto As New Bookmark
-                                    BookmarkFoto = .Selection.Bookmarks("Tes_Foto")
+                                    Dim BookmarkFoto As Bookmark = .Selection.Bookmarks("Tes_Foto")
                                     BookmarkFoto.Select()
 
                                     Dim objImage As New Reports.ImageClass(ConfigurazioniSoftware.PercorsoFilesFoto & RowDip.Foto)
