@@ -67,7 +67,7 @@ Public Class ExportToWord
         objDip.ConfigurazioniSoftware = ConfigurazioniSoftware
 
         Dim doc As Document
-        Dim objNewDoc As Document
+        Dim objTemplateDoc As Document
         Dim RowDip As CommonObj.DipendenteClass
         Dim NomiFile As New List(Of String)
 
@@ -80,7 +80,7 @@ Public Class ExportToWord
             With objWord
                 ' The template is opened once and kept open as the copy source for every employee;
                 ' its path is the configured folder joined directly to the configured file name.
-                objNewDoc = .Documents.Open(ConfigurazioniSoftware.PercorsoFilesDoc & ConfigurazioniSoftware.CurrentOptions.DipendentiTesserino_Template)
+                objTemplateDoc = .Documents.Open(ConfigurazioniSoftware.PercorsoFilesDoc & ConfigurazioniSoftware.CurrentOptions.DipendentiTesserino_Template)
 
                 For Each id_dipendente As Int32 In IDDipendenti
                     RowDip = objDip.GetDipendente_ByID(id_dipendente)
@@ -97,7 +97,7 @@ Public Class ExportToWord
                         ' Selection belongs to the active document, so the template must be active
                         ' to copy its whole content. The new blank document must then be active to
                         ' receive the paste through the clipboard.
-                        Call objNewDoc.Activate()
+                        Call objTemplateDoc.Activate()
                         Call .Selection.WholeStory()
                         Call .Selection.Copy()
 
@@ -247,9 +247,9 @@ Public Class ExportToWord
                     End If
                 Next
 
-                Call objNewDoc.Close()
-                Call objNewDoc.Dispose()
-                objNewDoc = Nothing
+                Call objTemplateDoc.Close()
+                Call objTemplateDoc.Dispose()
+                objTemplateDoc = Nothing
 
                 ' Quits Word on the success path; on error the Catch block quits it instead.
                 Call .Quit()
